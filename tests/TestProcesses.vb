@@ -4,7 +4,10 @@ Module TestProcesses
     Function StartCopy(ByVal name As String) As Process
         Dim copy As String = IO.Path.Combine(IO.Path.GetTempPath(), name)
         If Not IO.File.Exists(copy) Then IO.File.Copy("/bin/sleep", copy)
-        Return Process.Start(copy, "60")
+        Dim p As Process = Process.Start(copy, "60")
+        ' Just after Process.Start the child may not show under its own name yet.
+        WaitFor(Function() Process.GetProcessById(p.Id).ProcessName = name)
+        Return p
     End Function
 
     Sub EndAll(ByVal ParamArray procs() As Process)
