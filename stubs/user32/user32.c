@@ -37,10 +37,16 @@ static Window find(Display *d, Window w, const char *cls, const char *title)
     return found;
 }
 
-/* a window of another program may close while the tree is walked */
+/* a window of another program may close while it is looked at or sent to */
 static int ignore_error(Display *d, XErrorEvent *e)
 {
     return 0;
+}
+
+static Display *open_display(void)
+{
+    XSetErrorHandler(ignore_error);
+    return XOpenDisplay(NULL);
 }
 
 intptr_t FindWindowA(const char *cls, const char *title)
@@ -48,9 +54,8 @@ intptr_t FindWindowA(const char *cls, const char *title)
     Display *d;
     Window found;
 
-    if (title == NULL || (d = XOpenDisplay(NULL)) == NULL)
+    if (title == NULL || (d = open_display()) == NULL)
         return 0;
-    XSetErrorHandler(ignore_error);
     found = find(d, DefaultRootWindow(d), cls, title);
     XCloseDisplay(d);
     return found;
@@ -61,7 +66,7 @@ intptr_t SendMessage(intptr_t hwnd, unsigned int msg, intptr_t wparam, intptr_t 
     Display *d;
     XEvent e;
 
-    if (msg != WM_CLOSE || (d = XOpenDisplay(NULL)) == NULL)
+    if (msg != WM_CLOSE || (d = open_display()) == NULL)
         return 0;
     memset(&e, 0, sizeof e);
     e.xclient.type = ClientMessage;
