@@ -56,13 +56,18 @@ Public Class TalvozoLibPID
             Dim x As Integer = Nothing
             x = 0
             Do
-                If (returnPIDLifeTime(browser_proc(x).StartTime()) > check_time) Then
-                    If (comparePID(browser_proc(x).Id(), browser_start_PID_VALUE) = True) Then
-                    Else
-                        browser_proc(x).Kill()
-                        checkRunTimePID = True
+                ' A process that exits during the check is passed over.
+                Try
+                    If (returnPIDLifeTime(browser_proc(x).StartTime()) > check_time) Then
+                        If (comparePID(browser_proc(x).Id(), browser_start_PID_VALUE) = True) Then
+                        Else
+                            browser_proc(x).Kill()
+                            checkRunTimePID = True
+                        End If
                     End If
-                End If
+                Catch ex As InvalidOperationException
+                Catch ex As ComponentModel.Win32Exception
+                End Try
                 x = x + 1
             Loop Until x >= browser_proc.Length
         End If
@@ -133,8 +138,13 @@ Public Class TalvozoLibHwnd
         If Not pPrograme.Length = "0" Then
             Dim i As Integer
             For i = 0 To pPrograme.Length - 1
-                ' Kills every process with this name, not only those this library started.
-                pPrograme(i).Kill()
+                ' Kills every process with this name, not only those this library started. One
+                ' that exits before its turn is passed over.
+                Try
+                    pPrograme(i).Kill()
+                Catch ex As InvalidOperationException
+                Catch ex As ComponentModel.Win32Exception
+                End Try
             Next
 
         End If
