@@ -120,7 +120,7 @@ Public Class TalvozoLibHwnd
         ' With one_copy, nothing starts if any process of that name already runs or the file
         ' is missing.
         If one_copy = True Then
-            If pPrograme.Length = "0" Then
+            If pPrograme.Length = 0 Then
                 If IO.File.Exists(prog_path) Then
                     Shell(prog_path, vbMinimizedFocus)
                 End If
@@ -135,7 +135,7 @@ Public Class TalvozoLibHwnd
     ' stop Application by procces name 
     Public Sub stop_program(Optional ByVal prog_name As String = "TalvozoBrowser")
         Dim pPrograme() As Process = Process.GetProcessesByName(prog_name)
-        If Not pPrograme.Length = "0" Then
+        If Not pPrograme.Length = 0 Then
             Dim i As Integer
             For i = 0 To pPrograme.Length - 1
                 ' Kills every process with this name, not only those this library started. One
