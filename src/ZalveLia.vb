@@ -23,8 +23,8 @@ Public Class TalvozoLibPID
     Private Function returnPIDLifeTime(ByVal start_time As String)
         Dim starttime As Date = start_time
         Dim stoptime As Date = Now
-        ' DateDiff counts minute boundaries crossed, not whole minutes, so 10:14:59 to
-        ' 10:15:00 gives 1.
+        ' DateDiff counts whole minutes, not minute boundaries crossed, so 10:14:59 to
+        ' 10:15:00 gives 0.
         Return DateDiff(DateInterval.Minute, starttime, stoptime)
     End Function
 
