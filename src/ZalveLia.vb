@@ -20,12 +20,10 @@ Public Class TalvozoLibPID
         Return browser_pid
     End Function
     'get run time PID
-    Private Function returnPIDLifeTime(ByVal start_time As String)
-        Dim starttime As Date = start_time
-        Dim stoptime As Date = Now
+    Private Function returnPIDLifeTime(ByVal start_time As Date) As Long
         ' DateDiff counts whole minutes, not minute boundaries crossed, so 10:14:59 to
         ' 10:15:00 gives 0.
-        Return DateDiff(DateInterval.Minute, starttime, stoptime)
+        Return DateDiff(DateInterval.Minute, start_time, Now)
     End Function
 
     Private Function comparePID(ByVal checkPID As Integer, ByVal browser_start_PID_VALUE() As Integer)
