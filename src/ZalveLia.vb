@@ -6,8 +6,7 @@ Public Class TalvozoLibPID
         Dim browser_pid(1) As Integer
         Dim browser_proc() As Process = Process.GetProcessesByName(prog_name)
         If (browser_proc.Length > 0) Then
-            Dim x As Integer = Nothing
-            x = 0
+            Dim x As Integer = 0
             ' ReDim Preserve to n gives n+1 slots, so the last slot keeps 0. With no process
             ' found, the two slots from the Dim are both 0.
             ReDim Preserve browser_pid(browser_proc.Length)
@@ -28,8 +27,7 @@ Public Class TalvozoLibPID
 
     Private Function comparePID(ByVal checkPID As Integer, ByVal browser_start_PID_VALUE() As Integer)
 
-        Dim x As Integer = Nothing
-        x = 0
+        Dim x As Integer = 0
         ' Do...Loop Until runs the body before testing, so the array must hold at least one
         ' element.
         Do
@@ -51,8 +49,7 @@ Public Class TalvozoLibPID
         checkRunTimePID = False
         Dim browser_proc() As Process = Process.GetProcessesByName(prog_name)
         If (browser_proc.Length > 0) Then
-            Dim x As Integer = Nothing
-            x = 0
+            Dim x As Integer = 0
             Do
                 ' A process that exits during the check is passed over.
                 Try
